@@ -92,7 +92,8 @@ Public Class TelnetConnection
     End Sub
 
     Private Sub New(ByVal hostname As String)
-
+        ' The parameter hides modGlobals' HOSTNAME, which Open connects to.
+        modGlobals.HOSTNAME = hostname
         Dim TimerDelegate As Threading.TimerCallback = AddressOf CheckConnection
         ' The first check comes after 30 s, then one every second.
         supervisionTimer = New Threading.Timer(TimerDelegate, TCPstate, 30000, 1000)
