@@ -1,3 +1,6 @@
+' Windows Forms timers under Mono tick unreliably while other tests run beside them.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Reaches the controls' protected mouse handlers as a press, drag and release would.
 ''' </summary>
