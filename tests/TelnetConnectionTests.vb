@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' The link is one instance per process and its supervision timer counts from its making, so its
 ''' whole life is one ordered test. A listener on 127.0.0.2 port 11123 plays the console.
