@@ -80,17 +80,21 @@ Public Class MyButton
 
         Dim bm As New System.Drawing.Bitmap(Me.Width, Me.Height)
         Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
+        Dim brText As New SolidBrush(ForeColor)
 
-        ' An index past the last image draws no image instead of throwing.
-        If imlImageList.Images.Count > bytImageIndex Then
-            g.DrawImage(imlImageList.Images(bytImageIndex), 0, 0)
+        ' No ImageList, or an index past the last image, draws no image instead of throwing.
+        If imlImageList IsNot Nothing AndAlso imlImageList.Images.Count > bytImageIndex Then
+            ' The ImageList hands out a new copy of the image on each call.
+            Using img As Image = imlImageList.Images(bytImageIndex)
+                g.DrawImage(img, 0, 0)
+            End Using
         End If
         If Text.Length > 0 Then
             ' Only the first "|" splits the text. Any later ones stay in the second line.
             If Text.IndexOf("|") = -1 Then
                 Dim p As New System.Drawing.SizeF
                 p = g.MeasureString(Text, Font)
-                g.DrawString(Text, Font, New SolidBrush(ForeColor), (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 2 + bytDown)
+                g.DrawString(Text, Font, brText, (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 2 + bytDown)
             Else
                 Dim TextLine1, TextLine2 As String
                 Dim p As New System.Drawing.SizeF
@@ -98,17 +102,21 @@ Public Class MyButton
                 p = g.MeasureString(TextLine1, Font)
                 ' The two lines sit at 1/5 and 4/5 of the free height. For example, with height 50
                 ' and text height 10, they are drawn at y=8 and y=32.
-                g.DrawString(TextLine1, Font, New SolidBrush(ForeColor), (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 5 + bytDown)
+                g.DrawString(TextLine1, Font, brText, (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 5 + bytDown)
 
                 TextLine2 = Text.Substring(Text.IndexOf("|") + 1)
                 p = g.MeasureString(TextLine2, Font)
-                g.DrawString(TextLine2, Font, New SolidBrush(ForeColor), (ClientSize.Width - p.Width) / 2 + intTextOffset, 4 * (ClientSize.Height - p.Height) / 5 + bytDown)
+                g.DrawString(TextLine2, Font, brText, (ClientSize.Width - p.Width) / 2 + intTextOffset, 4 * (ClientSize.Height - p.Height) / 5 + bytDown)
             End If
         End If
 
         ' Everything is drawn off-screen first and copied in one step, which avoids flicker.
         e.Graphics.DrawImage(bm, 0, 0)
 
+        ' The per-paint bitmap, graphics and brush are released every time.
+        brText.Dispose()
+        bm.Dispose()
+        g.Dispose()
         MyBase.OnPaint(e)
     End Sub
 

@@ -129,6 +129,7 @@ Public Class MyPot
 
             Dim fntTiny As New Font("system", 7, FontStyle.Regular)
             g.DrawString(Text, fntTiny, New SolidBrush(colTextColor), 8, 3)
+            fntTiny.Dispose()
 
         End If
 
@@ -192,9 +193,9 @@ Public Class MyPot
                     TimerPot.Enabled = True
                 End If
             End If
-            MyBase.OnMouseDown(e)
             Invalidate()
         End If
+        MyBase.OnMouseDown(e)
 
     End Sub
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)

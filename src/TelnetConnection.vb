@@ -31,11 +31,14 @@ Public Class TelnetConnection
         If cn IsNot Nothing Then
             cn.client.Client.Close()
             cn.client.Close()
+            cn.supervisionTimer.Dispose()
+            cn = Nothing
         End If
     End Sub
 
     ''' <summary>
-    ''' hostName only matters on the first call. Later calls return the existing instance.
+    ''' hostName only matters on the first call, or the first after CloseInstance. Later calls
+    ''' return the existing instance.
     ''' </summary>
     Public Shared Function GetInstance(ByVal hostName As String) As TelnetConnection
         If cn Is Nothing Then
@@ -128,7 +131,8 @@ Public Class TelnetConnection
             Cleanup(e)
 
         Catch f As Exception
-            busy = False
+            ' A failed socket write surfaces as an IOException.
+            Cleanup(f)
         End Try
         busy = False
     End Sub
@@ -177,7 +181,7 @@ Public Class TelnetConnection
             Cleanup(ex)
 
         Catch ex As Exception
-            busy = False
+            Cleanup(ex)
         End Try
 
         If (echo) Then
@@ -232,7 +236,7 @@ Public Class TelnetConnection
             Cleanup(ex)
 
         Catch ex As Exception
-            busy = False
+            Cleanup(ex)
         End Try
     End Sub
 

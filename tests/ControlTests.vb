@@ -62,6 +62,9 @@ Public Class MyButtonTests
 
         b.ImageList = Images(Color.Red)
         Assert.NotEqual(Color.Red.ToArgb(), Centre(b))
+        ' A button is painted before its ImageList is given.
+        b.ImageList = Nothing
+        Assert.NotEqual(Color.Red.ToArgb(), Centre(b))
     End Sub
 
     ''' <summary>

@@ -74,5 +74,16 @@ Public Class TelnetConnectionTests
         TelnetConnection.CloseInstance()
         Assert.Equal("", Receive(peer))
         listener.Stop()
+
+        ' A link closed while it connects leaves the next one free to connect.
+        TelnetConnection.GetInstance("127.0.0.2").IsOpen()
+        TelnetConnection.CloseInstance()
+        Threading.Thread.Sleep(300)
+        listener.Start()
+        link = TelnetConnection.GetInstance("127.0.0.2")
+        peer = AcceptConsole(listener, link)
+        Assert.True(OpenWithin(link, 5))
+        TelnetConnection.CloseInstance()
+        listener.Stop()
     End Sub
 End Class
