@@ -50,8 +50,7 @@ Public Class StringTok
     ''' There is no bounds check. An index outside 0 to TokenCount-1 throws.
     ''' </summary>
     Public Function GetToken(ByVal tkIndex As Integer) As String
-        Dim data As String = tokens(tkIndex)
-        Return data
+        Return tokens(tkIndex)
     End Function
 
     Public Function NextToken() As Object
