@@ -97,9 +97,8 @@ Public Class TelnetConnection
     Private Sub New(ByVal hostname As String)
         ' The parameter hides modGlobals' HOSTNAME, which Open connects to.
         modGlobals.HOSTNAME = hostname
-        Dim TimerDelegate As Threading.TimerCallback = AddressOf CheckConnection
         ' The first check comes after 30 s, then one every second.
-        supervisionTimer = New Threading.Timer(TimerDelegate, TCPstate, 30000, 1000)
+        supervisionTimer = New Threading.Timer(AddressOf CheckConnection, TCPstate, 30000, 1000)
     End Sub
 
     Public Sub WriteString(ByVal s As String)
@@ -143,7 +142,6 @@ Public Class TelnetConnection
         End While
         busy = True
         Dim s As String
-        Dim waitCount As Integer = 0
 
         If (Not IsOpen()) Then
             busy = False
@@ -161,7 +159,6 @@ Public Class TelnetConnection
             ' Spins until data arrives, the stream becomes unreadable, or Cleanup sets Abort.
             While (Not ns.DataAvailable() AndAlso ns.CanRead AndAlso Not Abort)
                 System.Threading.Thread.Sleep(0)
-                waitCount += 1
             End While
             If ns.CanRead = False Or Abort = True Then
                 busy = False
