@@ -120,8 +120,7 @@ Public Class MyPot
         g.DrawLine(New Pen(Color.White), 3, offset + 30, 16, offset + 30)
 
         'Draw the Level as a percentage
-        Dim p As New System.Drawing.SizeF
-        p = e.Graphics.MeasureString(Level.ToString + "%", Font)
+        Dim p As SizeF = e.Graphics.MeasureString(Level.ToString + "%", Font)
         g.DrawString(CStr(Level) + "%", Font, New SolidBrush(ForeColor), (ClientSize.Width - p.Width) / 2, 45 + (10 * bytTick))
 
         'Draw the Text
@@ -150,12 +149,10 @@ Public Class MyPot
             ' A drag is ignored while the arrow auto-repeat is running.
             If Not TimerPot.Enabled Then
 
-                Dim yLoc As Integer = e.Y
-
-                If yLoc < 30 Then
+                If e.Y < 30 Then
                     ' Can not go above 100%
                     Level = 100
-                ElseIf yLoc > (bytTick * 10) + 30 Then
+                ElseIf e.Y > (bytTick * 10) + 30 Then
                     'Can not go below 0%
                     Level = 0
                 Else
