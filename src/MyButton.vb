@@ -92,14 +92,12 @@ Public Class MyButton
         If Text.Length > 0 Then
             ' Only the first "|" splits the text. Any later ones stay in the second line.
             If Text.IndexOf("|") = -1 Then
-                Dim p As New System.Drawing.SizeF
-                p = g.MeasureString(Text, Font)
+                Dim p As SizeF = g.MeasureString(Text, Font)
                 g.DrawString(Text, Font, brText, (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 2 + bytDown)
             Else
                 Dim TextLine1, TextLine2 As String
-                Dim p As New System.Drawing.SizeF
                 TextLine1 = Text.Substring(0, Text.IndexOf("|"))
-                p = g.MeasureString(TextLine1, Font)
+                Dim p As SizeF = g.MeasureString(TextLine1, Font)
                 ' The two lines sit at 1/5 and 4/5 of the free height. For example, with height 50
                 ' and text height 10, they are drawn at y=8 and y=32.
                 g.DrawString(TextLine1, Font, brText, (ClientSize.Width - p.Width) / 2 + intTextOffset, (ClientSize.Height - p.Height) / 5 + bytDown)
