@@ -13,7 +13,7 @@ Public Class TelnetConnection
     Private Shared cn As TelnetConnection
     Private count As Integer
     Private connecting As Boolean = False
-    Private Thread As System.Threading.Thread
+    Private openThread As System.Threading.Thread
     Public lastMessage As String = "OK"
     ''' <summary>
     ''' Lets only one of Open, WriteString and ReadString use the stream at a time. Waiting callers
@@ -70,8 +70,8 @@ Public Class TelnetConnection
         If Not client.Client.Connected Then
             connecting = True
             TCPstate = state.Connecting
-            Thread = New System.Threading.Thread(AddressOf Open)
-            Thread.Start()
+            openThread = New System.Threading.Thread(AddressOf Open)
+            openThread.Start()
             Return False
         Else
             Return True
